@@ -1,0 +1,63 @@
+Option Explicit On
+Option Strict On
+Option Infer Off
+
+Imports GallaTor.Objets.Editions
+Imports GallaTor.Objets.References
+Imports Lordaren.Elevage.Editions
+Imports Lordaren.Elevage.Objets.Arsoe
+
+Namespace Elevage.Editions.Publipostages.DalteRio
+    ''' <summary>
+    ''' Bovine order form for keepers outside CL; code 1 and the title are all that set it apart
+    ''' from BonCommandeCL.
+    ''' </summary>
+    Public NotInheritable Class BonCommandeIpg
+        Inherits ElevageBaseArchivePublipostage(Of Cheptel)
+        ''' <summary>
+        ''' Marked obsolete so direct use warns at compile time; it delegates with a fixed Annee of
+        ''' 1950.
+        ''' </summary>
+        <Obsolete("Cette surcharge de Sub New() ne doit pas �tre utilis�e directement.")>
+        Sub New()
+            Me.New(New Annee(1950))
+        End Sub
+        Public Sub New(ByVal annee As Annee)
+            MyBase.New(annee)
+        End Sub
+
+        Protected Overrides Function LoadEntity(ByVal edit As IEditHisto) As Cheptel
+            ' Without this guard, a null edit would pass DirectCast as Nothing and fail with
+            ' NullReferenceException on LinkedCheptel.
+            ArgumentNullException.ThrowIfNull(edit, NameOf(edit))
+            Return DirectCast(edit, EditHistoElevage).LinkedCheptel
+        End Function
+
+        Public Overrides ReadOnly Property CodeModele As Integer
+            Get
+                Return 1
+            End Get
+        End Property
+        Public Overrides ReadOnly Property Titre As String
+            Get
+                Return "Bovins - Bon de commande (Hors CL)"
+            End Get
+        End Property
+        Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
+            Get
+                Return TypeDocEdit.BovinBonDeCommande
+            End Get
+        End Property
+        Public Overrides ReadOnly Property Annees As AnneeCollection
+            Get
+                Return Annee.GetAnnees(2006, 2007)
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property CodeOrganisme As String
+            Get
+                Return DalteRioGlobals.ServiceElevage67
+            End Get
+        End Property
+    End Class
+End Namespace

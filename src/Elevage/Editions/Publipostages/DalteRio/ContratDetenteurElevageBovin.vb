@@ -1,0 +1,62 @@
+Option Explicit On
+Option Strict On
+Option Infer Off
+
+Imports GallaTor.Objets.Editions
+Imports GallaTor.Objets.References
+Imports Lordaren.Elevage.Editions
+Imports Lordaren.Elevage.Objets.Arsoe
+
+Namespace Elevage.Editions.Publipostages.DalteRio
+    ''' <summary>
+    ''' Bovine keeper contract, returned as an Information document for years 2007 to 2008.
+    ''' </summary>
+    Public NotInheritable Class ContratDetenteurElevageBovin
+        Inherits ElevageBaseArchivePublipostage(Of Cheptel)
+        ''' <summary>
+        ''' Direct calls give a compiler warning; the overload forwards a fixed Annee of 1950.
+        ''' </summary>
+        <Obsolete("Cette surcharge de Sub New() ne doit pas �tre utilis�e directement.")>
+        Sub New()
+            Me.New(New Annee(1950))
+        End Sub
+        Public Sub New(ByVal annee As Annee)
+            MyBase.New(annee)
+        End Sub
+
+        Protected Overrides Function LoadEntity(ByVal edit As IEditHisto) As Cheptel
+            ' A null edit throws ArgumentNullException; an edit of any type but EditHistoElevage
+            ' throws InvalidCastException.
+            ArgumentNullException.ThrowIfNull(edit, NameOf(edit))
+            Return DirectCast(edit, EditHistoElevage).LinkedCheptel
+        End Function
+
+        Public Overrides ReadOnly Property CodeModele As Integer
+            Get
+                ' Code 906 belongs with the other Information letters numbered 901 to 907.
+                Return 906
+            End Get
+        End Property
+        Public Overrides ReadOnly Property Titre As String
+            Get
+                Return "Bovins - Contrat d�tenteur"
+            End Get
+        End Property
+        Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
+            Get
+                Return TypeDocEdit.Information
+            End Get
+        End Property
+        Public Overrides ReadOnly Property Annees As AnneeCollection
+            Get
+                Return Annee.GetAnnees(2007, 2008)
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property CodeOrganisme As String
+            Get
+                Return DalteRioGlobals.ServiceElevage67
+            End Get
+        End Property
+    End Class
+End Namespace

@@ -1,0 +1,63 @@
+Option Explicit On
+Option Strict On
+Option Infer Off
+
+Imports GallaTor.Objets.Editions
+Imports GallaTor.Objets.References
+Imports Lordaren.Elevage.Editions
+Imports Lordaren.Elevage.Objets.Arsoe
+
+Namespace Elevage.Editions.Publipostages.DalteRio
+    ''' <summary>
+    ''' Letter sending the ECB contract; its range of 2006 to 2008 is the widest here, matched only
+    ''' by LogicielDetenteurEnvoiConvention.
+    ''' </summary>
+    Public NotInheritable Class CourrierContratEcb
+        Inherits ElevageBaseArchivePublipostage(Of Cheptel)
+        ''' <summary>
+        ''' Direct calls produce a compiler warning; the overload delegates with a fixed year of
+        ''' 1950.
+        ''' </summary>
+        <Obsolete("Cette surcharge de Sub New() ne doit pas �tre utilis�e directement.")>
+        Sub New()
+            Me.New(New Annee(1950))
+        End Sub
+        Public Sub New(ByVal annee As Annee)
+            MyBase.New(annee)
+        End Sub
+
+        Protected Overrides Function LoadEntity(ByVal edit As IEditHisto) As Cheptel
+            ' A null edit throws ArgumentNullException; a non-EditHistoElevage edit throws
+            ' InvalidCastException at the cast.
+            ArgumentNullException.ThrowIfNull(edit, NameOf(edit))
+            Return DirectCast(edit, EditHistoElevage).LinkedCheptel
+        End Function
+
+        Public Overrides ReadOnly Property CodeModele As Integer
+            Get
+                Return 904
+            End Get
+        End Property
+        Public Overrides ReadOnly Property Titre As String
+            Get
+                Return "Bovins - Envoi Contrat ECB"
+            End Get
+        End Property
+        Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
+            Get
+                Return TypeDocEdit.Information
+            End Get
+        End Property
+        Public Overrides ReadOnly Property Annees As AnneeCollection
+            Get
+                Return Annee.GetAnnees(2006, 2008)
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property CodeOrganisme As String
+            Get
+                Return DalteRioGlobals.ServiceElevage67
+            End Get
+        End Property
+    End Class
+End Namespace

@@ -1,0 +1,63 @@
+Option Explicit On
+Option Strict On
+Option Infer Off
+
+Imports GallaTor.Objets.Editions
+Imports GallaTor.Objets.References
+Imports Lordaren.Elevage.Editions
+Imports Lordaren.Elevage.Objets.Arsoe
+
+Namespace Elevage.Editions.Publipostages.DalteRio
+    ''' <summary>
+    ''' Herd registration reply letter; one of two models with TypeDocEdit.CorrespondanceEDE67 and
+    ''' years 2007 to 2008.
+    ''' </summary>
+    Public NotInheritable Class CourrierRetourEnregistrementCheptel
+        Inherits ElevageBaseArchivePublipostage(Of Cheptel)
+        ''' <summary>
+        ''' The obsolete overload warns on direct use and forwards a fixed year of 1950.
+        ''' </summary>
+        <Obsolete("Cette surcharge de Sub New() ne doit pas �tre utilis�e directement.")>
+        Sub New()
+            Me.New(New Annee(1950))
+        End Sub
+        Public Sub New(ByVal annee As Annee)
+            MyBase.New(annee)
+        End Sub
+
+        Protected Overrides Function LoadEntity(ByVal edit As IEditHisto) As Cheptel
+            ' Null check first; an edit not of type EditHistoElevage then throws
+            ' InvalidCastException at the cast.
+            ArgumentNullException.ThrowIfNull(edit, NameOf(edit))
+            Return DirectCast(edit, EditHistoElevage).LinkedCheptel
+        End Function
+
+        Public Overrides ReadOnly Property CodeModele As Integer
+            Get
+                ' Codes 9001 and 9002 mark the two CorrespondanceEDE67 letters.
+                Return 9001
+            End Get
+        End Property
+        Public Overrides ReadOnly Property Titre As String
+            Get
+                Return "Cheptel - Courrier retour d'enregistrement"
+            End Get
+        End Property
+        Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
+            Get
+                Return TypeDocEdit.CorrespondanceEDE67
+            End Get
+        End Property
+        Public Overrides ReadOnly Property Annees As AnneeCollection
+            Get
+                Return Annee.GetAnnees(2007, 2008)
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property CodeOrganisme As String
+            Get
+                Return DalteRioGlobals.ServiceElevage67
+            End Get
+        End Property
+    End Class
+End Namespace

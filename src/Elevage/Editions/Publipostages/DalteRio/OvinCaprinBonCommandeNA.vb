@@ -1,0 +1,62 @@
+Option Explicit On
+Option Strict On
+Option Infer Off
+
+Imports GallaTor.Objets.Editions
+Imports GallaTor.Objets.References
+Imports Lordaren.Elevage.Editions
+Imports Lordaren.Elevage.Objets.Arsoe
+
+Namespace Elevage.Editions.Publipostages.DalteRio
+    ''' <summary>
+    ''' Order form for dwarf goats and Ouessant sheep; OvinCaprinBonCommandeNAAvant2008 shares its
+    ''' type and years.
+    ''' </summary>
+    Public NotInheritable Class OvinCaprinBonCommandeNA
+        Inherits ElevageBaseArchivePublipostage(Of Cheptel)
+        ''' <summary>
+        ''' Direct calls give a compiler warning; the overload forwards a fixed year of 1950.
+        ''' </summary>
+        <Obsolete("Cette surcharge de Sub New() ne doit pas �tre utilis�e directement.")>
+        Sub New()
+            Me.New(New Annee(1950))
+        End Sub
+        Public Sub New(ByVal annee As Annee)
+            MyBase.New(annee)
+        End Sub
+
+        Protected Overrides Function LoadEntity(ByVal edit As IEditHisto) As Cheptel
+            ' Guarding first makes a null edit raise ArgumentNullException naming edit, not
+            ' NullReferenceException from LinkedCheptel.
+            ArgumentNullException.ThrowIfNull(edit, NameOf(edit))
+            Return DirectCast(edit, EditHistoElevage).LinkedCheptel
+        End Function
+
+        Public Overrides ReadOnly Property CodeModele As Integer
+            Get
+                Return 1007
+            End Get
+        End Property
+        Public Overrides ReadOnly Property Titre As String
+            Get
+                Return "Ovins/Caprins - Bon de commande (Ch�vres naines et moutons Ouessant)"
+            End Get
+        End Property
+        Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
+            Get
+                Return TypeDocEdit.OvinCaprinBonDeCommande
+            End Get
+        End Property
+        Public Overrides ReadOnly Property Annees As AnneeCollection
+            Get
+                Return Annee.GetAnnees(2007, 2008)
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property CodeOrganisme As String
+            Get
+                Return DalteRioGlobals.ServiceElevage67
+            End Get
+        End Property
+    End Class
+End Namespace
