@@ -63,6 +63,13 @@ Public MustInherit Class BaseDeTest
         Return File.ReadAllText(Path.Combine(Dossier, "sortie", fichier)).Replace(ChrW(&HA0), " ").Replace(ChrW(&H202F), " ")
     End Function
 
+    ''' <summary>
+    ''' The value of a field in a copy the start saved (its first line).
+    ''' </summary>
+    Protected Function Champ(fichier As String, nom As String) As String
+        Return Sortie(fichier).Split(Environment.NewLine).First(Function(ligne) ligne.StartsWith(nom & " = ")).Substring(nom.Length + 3)
+    End Function
+
     Protected Function Existe(fichier As String) As Boolean
         Return File.Exists(Path.Combine(Dossier, "sortie", fichier))
     End Function
