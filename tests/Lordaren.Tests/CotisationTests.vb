@@ -145,6 +145,18 @@ Public Class CotisationTests
     End Sub
 
     <Fact>
+    Public Sub Ipg2007NeLaissePasLaCommandeDuLivreAuMembreSuivant()
+        Cotisation(1, 2007)
+        Cotisation(2, 2007)
+        Sql("UPDATE cotisation SET notification_electronique = 1 WHERE id_facture = 1")
+
+        Lancer("cotisation", "Doc_Lettre_Cotis_IPG", "2007", "1", "2")
+
+        Assert.Equal("mon livre des bovins - 2006", Champ("Doc_Lettre_Cotis_IPG-1.txt", "CommandeLivre"))
+        Assert.Equal("", Champ("Doc_Lettre_Cotis_IPG-2.txt", "CommandeLivre"))
+    End Sub
+
+    <Fact>
     Public Sub IpgRappelReeditionReprendLesDatesDesEnvois()
         Cotisation(1, 2007)
         Historique(1, 1, "AppelCotisation", "2007-03-01 10:00:00", "2007-04-02 10:00:00", "2007-05-03 10:00:00")

@@ -227,6 +227,7 @@ Friend NotInheritable Class Doc_Lettre_Cotis_IPG
                 .ShapeSetVisible(1, True)
                 .ShapeSetVisible(2, False)
 
+                .FormFieldSetValue("CommandeLivre", "")
                 .FormFieldSetValue("CkLivre", "")
                 .FormFieldSetValue("InfoNotif", "")
             End If
