@@ -40,11 +40,7 @@ Namespace Facturation.Objets
             If table.Rows.Count = 0 Then
                 Throw New ArgumentException("Aucun tiers n'a l'identifiant " & idTiers & ".", NameOf(idTiers))
             End If
-            Return Creer(table.Rows(0))
-        End Function
-
-        Friend Shared Function Creer(row As DataRow) As Tiers
-            Return If(row.IsNull("numero_cheptel"), New Tiers(row, 0), New Cheptel(row, 0))
+            Return If(table.Rows(0).IsNull("numero_cheptel"), New Tiers(table.Rows(0), 0), New Cheptel(table.Rows(0), 0))
         End Function
 
         Protected Overrides Sub FillEntityFromDataRow(row As DataRow, rowPosition As Integer)
