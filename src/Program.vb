@@ -74,7 +74,7 @@ Friend Module Program
             Case "cotisation"
                 Cotiser(mots, options, services, journal)
             Case "bon-commande"
-                Dim modele As ElevageDalteRioBonCommande = DirectCast(Creer(mots(1), New BonCommande(mots(1))), ElevageDalteRioBonCommande)
+                Dim modele As ElevageDalteRioBonCommande = DirectCast(Creer(mots(1), New BonCommande()), ElevageDalteRioBonCommande)
                 Dim fact As Facture = Facture.Load(Integer.Parse(mots(3), CultureInfo.InvariantCulture))
                 Dim publipostage As ElevageFacturationBaseMonoGroupPublipostage(Of Facture)
                 Select Case mots(2)

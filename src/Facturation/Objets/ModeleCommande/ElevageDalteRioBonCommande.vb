@@ -3,16 +3,9 @@ Imports Lordaren.Facturation.Editions
 Namespace Facturation.Objets.ModeleCommande
 
     ''' <summary>
-    ''' An order-form model, by its code.
+    ''' An order-form model, which the DalteRio models are built on.
     ''' </summary>
     Public NotInheritable Class BonCommande
-
-        Public Sub New(code As String)
-            Me.Code = code
-        End Sub
-
-        Public ReadOnly Property Code As String
-
     End Class
 
     ''' <summary>
@@ -23,10 +16,7 @@ Namespace Facturation.Objets.ModeleCommande
 
         Protected Sub New(bon As BonCommande)
             ArgumentNullException.ThrowIfNull(bon, NameOf(bon))
-            Me.Bon = bon
         End Sub
-
-        Public ReadOnly Property Bon As BonCommande
 
         Protected MustOverride Sub InternalMajArticleSpecifique(cde As Commande)
 
