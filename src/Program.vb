@@ -1,3 +1,7 @@
+Option Explicit On
+Option Infer Off
+Option Strict On
+
 Imports System.ComponentModel.Design
 Imports System.Globalization
 Imports System.IO
@@ -37,25 +41,25 @@ Friend Module Program
         {"publipostage", 4}, {"reimpression", 4}, {"relance", 5}, {"non-reponse", 4}, {"reponse", 5},
         {"archive", 3}, {"cotisation", 4}, {"bon-commande", 4}, {"controle-laitier", 7}}
 
-    Function Main(args As String()) As Integer
+    Function Main(arguments As String()) As Integer
         Try
-            Return Executer(args, Console.Out)
-        Catch ex As Exception
-            Console.Error.WriteLine(ex.Message)
+            Return Executer(arguments, Console.Out)
+        Catch erreur As Exception
+            Console.Error.WriteLine(erreur.Message)
             Return 2
         End Try
     End Function
 
-    Friend Function Executer(args As String(), journal As TextWriter) As Integer
+    Friend Function Executer(arguments As String(), journal As TextWriter) As Integer
         Dim options As New Dictionary(Of String, String)
         Dim mots As New List(Of String)
         Dim i As Integer = 0
-        While i < args.Length
-            If args(i).StartsWith("--", StringComparison.Ordinal) AndAlso i + 1 < args.Length Then
-                options(args(i).Substring(2)) = args(i + 1)
+        While i < arguments.Length
+            If arguments(i).StartsWith("--", StringComparison.Ordinal) AndAlso i + 1 < arguments.Length Then
+                options(arguments(i).Substring(2)) = arguments(i + 1)
                 i += 2
             Else
-                mots.Add(args(i))
+                mots.Add(arguments(i))
                 i += 1
             End If
         End While
@@ -111,11 +115,11 @@ Friend Module Program
     ''' constructor takes.
     ''' </summary>
     Private Function Creer(nom As String, ParamArray arguments As Object()) As Object
-        Dim type As Type = GetType(Program).Assembly.GetTypes().FirstOrDefault(Function(t) t.Name = nom AndAlso Not t.IsAbstract)
-        If type Is Nothing Then
+        Dim classe As Type = GetType(Program).Assembly.GetTypes().FirstOrDefault(Function(t) t.Name = nom AndAlso Not t.IsAbstract)
+        If classe Is Nothing Then
             Throw New ArgumentException("Aucune classe ne s'appelle " & nom & ".", NameOf(nom))
         End If
-        Dim constructeur As ConstructorInfo = type.GetConstructors().Where(Function(c) c.GetParameters().Length <= arguments.Length).OrderByDescending(Function(c) c.GetParameters().Length).First()
+        Dim constructeur As ConstructorInfo = classe.GetConstructors().Where(Function(c) c.GetParameters().Length <= arguments.Length).OrderByDescending(Function(c) c.GetParameters().Length).First()
         Return constructeur.Invoke(BindingFlags.DoNotWrapExceptions, Nothing, arguments.Take(constructeur.GetParameters().Length).ToArray(), CultureInfo.InvariantCulture)
     End Function
 
@@ -161,8 +165,8 @@ Friend Module Program
             journal.WriteLine("{0} est hors des années {1} : aucune archive.", modele.Annee, annees)
         End If
         For Each edit As EditHistoElevage In modele.Archives()
-            Dim herd As Cheptel = modele.ChargerEntite(edit)
-            journal.WriteLine("{0} du {1} : {2} {3}, {4}", edit, edit.DateEdition.ToShortDateString(), herd.NumeroCheptel, herd.Denomination, herd.Commune)
+            Dim cheptel As Cheptel = modele.ChargerEntite(edit)
+            journal.WriteLine("{0} du {1} : {2} {3}, {4}", edit, edit.DateEdition.ToShortDateString(), cheptel.NumeroCheptel, cheptel.Denomination, cheptel.Commune)
         Next
     End Sub
 

@@ -1,3 +1,7 @@
+Option Explicit On
+Option Infer Off
+Option Strict On
+
 Imports System.Globalization
 Imports GallaTor.Extensions
 Imports GallaTor.Objets.Core

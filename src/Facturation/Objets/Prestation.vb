@@ -1,3 +1,7 @@
+Option Explicit On
+Option Infer Off
+Option Strict On
+
 Imports GallaTor.Objets.Core
 Imports Lordaren.Core.Data
 Imports Lordaren.InterServices.Objets

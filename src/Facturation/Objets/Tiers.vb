@@ -1,3 +1,7 @@
+Option Explicit On
+Option Infer Off
+Option Strict On
+
 Imports GallaTor.Domain.Entities
 Imports GallaTor.FastSerializer
 Imports GallaTor.Objets.Core

@@ -1,3 +1,7 @@
+Option Explicit On
+Option Infer Off
+Option Strict On
+
 Imports GallaTor.FastSerializer
 Imports Lordaren.Core.Data
 Imports Lordaren.Facturation.Objets
@@ -76,7 +80,7 @@ Namespace Elevage.Objets.Arsoe
                     Dim table As DataTable = New NewLordarenDataWorker().GetDataTable(Nothing, CommandType.Text,
                         "SELECT numero_boucle FROM stock_n98 WHERE pays = @pays AND numero_cheptel = @numero",
                         New SqlParameter("@pays", _NumeroCheptel.Pays), New SqlParameter("@numero", _NumeroCheptel.Numero))
-                    _StockN98Disponible = table.Rows.Cast(Of DataRow)().Select(Function(row) CStr(row(0))).ToList()
+                    _StockN98Disponible = table.Rows.Cast(Of DataRow)().Select(Function(ligne) CStr(ligne(0))).ToList()
                 End If
                 Return _StockN98Disponible
             End Get

@@ -1,3 +1,7 @@
+Option Explicit On
+Option Infer Off
+Option Strict On
+
 Imports Lordaren.Core.Data
 Imports Microsoft.Data.SqlClient
 

@@ -1,3 +1,7 @@
+Option Explicit On
+Option Infer Off
+Option Strict On
+
 Imports Lordaren.Facturation.Editions
 
 Namespace Facturation.Objets.ModeleCommande
@@ -39,11 +43,11 @@ Namespace Facturation.Objets.ModeleCommande
             Return Charger(LoadAvisPrelevement(fact), services, fact)
         End Function
 
-        Private Shared Function Charger(publipostage As Type, services As IServiceProvider, fact As Facture) As ElevageFacturationBaseMonoGroupPublipostage(Of Facture)
+        Private Shared Function Charger(typePublipostage As Type, services As IServiceProvider, fact As Facture) As ElevageFacturationBaseMonoGroupPublipostage(Of Facture)
             ArgumentNullException.ThrowIfNull(fact, NameOf(fact))
-            Dim mailing = DirectCast(Activator.CreateInstance(publipostage, services, fact.Annee), ElevageFacturationBaseMonoGroupPublipostage(Of Facture))
-            mailing.InternalAjouterElement(fact)
-            Return mailing
+            Dim publipostage As ElevageFacturationBaseMonoGroupPublipostage(Of Facture) = DirectCast(Activator.CreateInstance(typePublipostage, services, fact.Annee), ElevageFacturationBaseMonoGroupPublipostage(Of Facture))
+            publipostage.InternalAjouterElement(fact)
+            Return publipostage
         End Function
 
     End Class

@@ -1,3 +1,7 @@
+Option Explicit On
+Option Infer Off
+Option Strict On
+
 Imports GallaTor.Objets.References
 Imports Lordaren.Core.Editions
 Imports Lordaren.Facturation.Editions.Documents.DalteRio
