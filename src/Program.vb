@@ -6,6 +6,7 @@ Imports System.ComponentModel.Design
 Imports System.Globalization
 Imports System.IO
 Imports System.Reflection
+Imports GallaTor.Objets.Core
 Imports GallaTor.Objets.Editions
 Imports GallaTor.Objets.References
 Imports Lordaren.Core.Data
@@ -127,7 +128,7 @@ Friend Module Program
         Return mots.Skip(debut).Select(Function(mot) Integer.Parse(mot, CultureInfo.InvariantCulture))
     End Function
 
-    Private Sub Publier(Of T)(publipostage As ElevageFacturationBaseMonoGroupPublipostage(Of T), charger As Func(Of Integer, T), mots As List(Of String), journal As TextWriter)
+    Private Sub Publier(Of T As DataEntity)(publipostage As ElevageFacturationBaseMonoGroupPublipostage(Of T), charger As Func(Of Integer, T), mots As List(Of String), journal As TextWriter)
         Select Case mots(0)
             Case "publipostage"
                 For Each element As T In Entiers(mots, 3).Select(charger)
@@ -179,7 +180,19 @@ Friend Module Program
             Dim rang As Byte = Byte.Parse(options("rang"), CultureInfo.InvariantCulture)
             vue = Function(cotis) cotis.Facture.EditionAppelCotisation.GetSuivi(rang)
         End If
-        document.Generer(Entiers(mots, 3).Select(AddressOf Cotisation.Load).ToList(), mode, vue, True, journal)
+        Dim ecrits As IList(Of Cotisation) = document.Generer(Entiers(mots, 3).Select(AddressOf Cotisation.Load).ToList(), mode, vue, True, journal)
+        If mode <> ModeEditionDocument.Normal Then
+            Return
+        End If
+        ' Each letter written is recorded: a call starts the invoice's entry, a reminder adds the rank it printed.
+        For Each cotis As Cotisation In ecrits
+            Dim edit As EditHistoFact = cotis.Facture.EditionAppelCotisation
+            If mots(1).EndsWith("_Rappel", StringComparison.Ordinal) Then
+                edit.AjouterSuivi(CByte(edit.DernierSuivi.Rang + 1))
+            ElseIf edit Is Nothing Then
+                EditHistoFact.Enregistrer(EditHistoFact.AppelCotisation, cotis.Facture, Nothing)
+            End If
+        Next
     End Sub
 
 End Module

@@ -114,6 +114,22 @@ Public Class CotisationTests
     End Sub
 
     <Fact>
+    Public Sub LAppelPuisChaqueRappelEnregistrentLeRangImprime()
+        Cotisation(1, 2008)
+
+        Lancer("cotisation", "Doc_Lettre_Cotis_GDS", "2008", "1")
+        Lancer("cotisation", "Doc_Lettre_Cotis_GDS_Rappel", "2008", "1")
+        Dim premier As String = Champ("Doc_Lettre_Cotis_GDS_Rappel-1.txt", "Rang1")
+        Lancer("cotisation", "Doc_Lettre_Cotis_GDS_Rappel", "2008", "--mode", "Simulation", "1")
+        Lancer("cotisation", "Doc_Lettre_Cotis_GDS_Rappel", "2008", "--mode", "Reimpression", "--rang", "1", "1")
+        Lancer("cotisation", "Doc_Lettre_Cotis_GDS_Rappel", "2008", "1")
+
+        Assert.Equal("1", premier)
+        Assert.Equal("2", Champ("Doc_Lettre_Cotis_GDS_Rappel-1.txt", "Rang1"))
+        Assert.Equal(3L, Valeur("SELECT COUNT(*) FROM edit_histo e JOIN edit_histo_suivi s ON s.id_edition = e.id_edition WHERE e.type_edition = 'AppelCotisation' AND e.id_facture = 1"))
+    End Sub
+
+    <Fact>
     Public Sub UnRappelSansHistoriqueEstUneErreur()
         Cotisation(1, 2008)
 

@@ -68,8 +68,9 @@ Public Class PublipostageTests
             "INSERT INTO adresse_courrier VALUES (1, 'Cabinet Compta', '5 avenue Foch', NULL, '68100', 'Mulhouse')",
             "INSERT INTO commande VALUES (1, 'C-001', 'PRI')", "UPDATE facture SET id_commande = 1 WHERE id_facture = 2")
 
-        Lancer("publipostage", "LettreRenvoiCheque", "2008", "1", "2")
+        Dim journal As String = Lancer("publipostage", "LettreRenvoiCheque", "2008", "1", "2", "1")
 
+        Assert.Contains("Facture 1 : ignoré", journal)
         Dim lettres As String = Sortie("Doc_Lettre_Renvoi_Cheque-1.txt")
         Assert.Equal("92,50 €", Champ("Doc_Lettre_Renvoi_Cheque-1.txt", "Montant"))
         Assert.Equal(" - ", Champ("Doc_Lettre_Renvoi_Cheque-1.txt", "NumCommande"))

@@ -3,6 +3,7 @@ Option Infer Off
 Option Strict On
 
 Imports System.IO
+Imports GallaTor.Objets.Core
 Imports GallaTor.Objets.Editions
 Imports GallaTor.Objets.References
 Imports Lordaren.Core.Editions
@@ -16,7 +17,7 @@ Namespace Facturation.Editions
     ''' reminder batch holds history entries sent again. Each sending is recorded in the history of
     ''' the mailing, whose type is the group's name.
     ''' </summary>
-    Public MustInherit Class ElevageFacturationBaseMonoGroupPublipostage(Of T)
+    Public MustInherit Class ElevageFacturationBaseMonoGroupPublipostage(Of T As DataEntity)
 
         Private ReadOnly _Groupe As GroupeDocuments(Of T)
         Private ReadOnly _Elements As New List(Of T)
@@ -66,10 +67,10 @@ Namespace Facturation.Editions
         End Property
 
         ''' <summary>
-        ''' An element already in the mailing is not added twice.
+        ''' An element already in the mailing, the same entity even if loaded again, is not added twice.
         ''' </summary>
         Protected Overridable Function CheckElementValidity(entity As T) As Boolean
-            Return Not _Elements.Contains(entity)
+            Return Not _Elements.Any(Function(element) element.TypeEntiteMetier = entity.TypeEntiteMetier AndAlso element.IdentiteEntiteMetier = entity.IdentiteEntiteMetier)
         End Function
 
         ''' <summary>
