@@ -6,12 +6,9 @@ Namespace Extensions
 
     Public Module FormatExtensions
 
-        ''' <summary>
-        ''' Visual Basic strings have no escapes: the two characters \t stand for a tab.
-        ''' </summary>
         <Extension()>
         Public Function ToFormatInvariant(format As String, ParamArray args As Object()) As String
-            Return String.Format(CultureInfo.InvariantCulture, format.Replace("\t", vbTab), args)
+            Return String.Format(CultureInfo.InvariantCulture, format, args)
         End Function
 
         <Extension()>

@@ -10,12 +10,6 @@ Namespace TimeDateHelpers
             Return DateOnly.FromDateTime(Convert.ToDateTime(row(column), CultureInfo.InvariantCulture))
         End Function
 
-        Public Shared ReadOnly Property Now As DateOnly
-            Get
-                Return DateOnly.FromDateTime(Date.Now)
-            End Get
-        End Property
-
     End Class
 
 End Namespace

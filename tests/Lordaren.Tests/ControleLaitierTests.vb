@@ -8,7 +8,7 @@ Imports Xunit
 
 ''' <summary>
 ''' The milk-recording extraction of March 2008, for service 10: herds 67000001 (on direct debit,
-''' exempt), 67000002 (both ended) and 68000003.
+''' exempt), 67000002 (debit ended, exempt from April) and 68000003.
 ''' </summary>
 Public Class ControleLaitierTests
     Inherits BaseDeTest
@@ -25,7 +25,7 @@ Public Class ControleLaitierTests
                 $"INSERT INTO controle_laitier VALUES ('08', 10, '{cheptel}', 'N', 'A', '2', '4', 'S{id}', 0, '2008-02-15', 44, '200802', '2008-02-29')")
         Next
         Sql("INSERT INTO adhesion_prel_auto (numero_cheptel, code_organisme, code_categorie, date_debut, date_fin) VALUES ('67000001', 'EDE67', 'CLAIT', '2008-01-01', NULL), ('67000002', 'EDE67', 'CLAIT', '2007-01-01', '2008-02-01')",
-            "INSERT INTO complement_cheptel (code_type, code_organisme, numero_cheptel, date_debut, date_fin) VALUES ('FACL_BAXCO', 'EDE67', '67000001', '2008-01-01', NULL), ('FACL_BAXCO', 'EDE67', '67000002', '2008-01-01', '2010-01-01')")
+            "INSERT INTO complement_cheptel (code_type, code_organisme, numero_cheptel, date_debut, date_fin) VALUES ('FACL_BAXCO', 'EDE67', '67000001', '2008-01-01', NULL), ('FACL_BAXCO', 'EDE67', '67000002', '2008-04-01', NULL)")
     End Sub
 
     Private Function Charger(handler As EventHandler(Of DataProcessingEventArgs)) As ControleLaitier2008Collection

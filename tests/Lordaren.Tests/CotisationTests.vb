@@ -16,11 +16,13 @@ Public Class CotisationTests
         Sql($"UPDATE cotisation SET part_fdsea = {fdsea}, part_caisse_solidarite = {solidarite}")
 
         Lancer("cotisation", "Doc_Lettre_Cotis_GDS", "2008", "1")
+        Lancer("cotisation", "Doc_Lettre_Cotis_GDS_Rappel", "2008", "1")
 
-        Dim lettre As String = Sortie("Doc_Lettre_Cotis_GDS-1.txt")
         Assert.Equal(montantUnit, Champ("Doc_Lettre_Cotis_GDS-1.txt", "MontantUnit"))
-        Assert.Equal(fdsea = 1, lettre.Contains("- Cotisation F.D.S.E.A." & vbTab & ":" & vbTab & "0,15 €"))
-        Assert.Equal(solidarite = 1, lettre.Contains("- Caisse solidarité sanitaire" & vbTab & ":" & vbTab & "0,50 €"))
+        For Each lettre As String In {Sortie("Doc_Lettre_Cotis_GDS-1.txt"), Sortie("Doc_Lettre_Cotis_GDS_Rappel-1.txt")}
+            Assert.Equal(fdsea = 1, lettre.Contains("- Cotisation F.D.S.E.A." & vbTab & ":" & vbTab & "0,15 €"))
+            Assert.Equal(solidarite = 1, lettre.Contains("- Caisse solidarité sanitaire" & vbTab & ":" & vbTab & "0,50 €"))
+        Next
         Assert.Equal("0001-GDS08", Champ("Doc_Lettre_Cotis_GDS-1.txt", "NumFact"))
         Assert.Equal("31/12/2007", Champ("Doc_Lettre_Cotis_GDS-1.txt", "DtClotureLivre"))
     End Sub

@@ -246,9 +246,8 @@ Namespace Facturation.Objets.Extractions.DalteRio
 
 			Dim type As Lordaren.Elevage.Objets.GestionCheptel.TypeComplementCheptel = Lordaren.Elevage.Objets.GestionCheptel.TypeComplementCheptel.Load("FACL_BAXCO", Lordaren.Elevage.DalteRioGlobals.ServiceElevage67)
 
-			' The exemption is checked against today's date, not _DtFinMois, so extracting a past
-			' month again can give a different flag.
-			_PrinonoExemptCotisationBase = type.IsComplementActif(_Cheptel, DateOnlyHelper.Now)
+			' The exemption is checked at _DtFinMois, as the herd stood in the billed month.
+			_PrinonoExemptCotisationBase = type.IsComplementActif(_Cheptel, _DtFinMois)
 
 			' This needs the three trimmed text fields read above. If any of those columns is
 			' null, Nothing is passed for it.
