@@ -5,19 +5,13 @@ Imports GallaTor.Objets.References
 
 Namespace Objets.Editions
 
-    ''' <summary>
-    ''' Six names stand for one mode, the reprint of a history entry: each letter reads
-    ''' EditHistoView under the name it knows.
-    ''' </summary>
     Public Enum ModeEditionDocument
         Normal
         Preview
+        ''' <summary>
+        ''' The reprint of a history entry: each letter reads EditHistoView.
+        ''' </summary>
         Reimpression
-        Copy = Reimpression
-        ImprimerVue = Reimpression
-        EditHisto = Reimpression
-        EditHistory = Reimpression
-        Réédition = Reimpression
         PreparerImportationCourriers
         Facture
         Simulation
@@ -26,9 +20,7 @@ Namespace Objets.Editions
 
     Public Enum NumeroModeleDocument
         N1 = 1
-        Modele1 = N1
         N2 = 2
-        Modele2 = N2
     End Enum
 
     ''' <summary>

@@ -43,8 +43,8 @@ Public Class CotisationTests
     End Sub
 
     <Theory>
-    <InlineData("Modele1", 1, 2, "er", "01/03/2007")>
-    <InlineData("Modele2", 2, 1, "ème", "01/03/2007 suivi d'un rappel le 02/04/2007")>
+    <InlineData("N1", 1, 2, "er", "01/03/2007")>
+    <InlineData("N2", 2, 1, "ème", "01/03/2007 suivi d'un rappel le 02/04/2007")>
     Public Sub GdsRappel2007EcritLeRangDeSonModele(modele As String, ecrite As Integer, annulee As Integer, indice As String, envois As String)
         Cotisation(1, 2007)
         Historique(1, 1, "AppelCotisation", "2007-03-01 10:00:00")
@@ -79,7 +79,7 @@ Public Class CotisationTests
     <InlineData("Doc_Lettre_Cotis_GDS_Rappel", "Simulation")>
     <InlineData("Doc_Lettre_Cotis_IPG_Rappel", "Sommaire")>
     <InlineData("Doc_Lettre_Cotis_GDS", "Facture")>
-    <InlineData("Doc_Lettre_Cotis_IPG", "Copy")>
+    <InlineData("Doc_Lettre_Cotis_IPG", "Reimpression")>
     Public Sub CeModeNEcritRien(document As String, mode As String)
         Cotisation(1, 2008)
 
@@ -179,7 +179,7 @@ Public Class CotisationTests
         Cotisation(1, 2007)
         Historique(1, 1, "AppelCotisation", "2007-03-01 10:00:00", "2007-04-02 10:00:00", "2007-05-03 10:00:00")
 
-        Lancer("cotisation", "Doc_Lettre_Cotis_IPG_Rappel", "2007", "--mode", "Réédition", "--rang", "2", "1")
+        Lancer("cotisation", "Doc_Lettre_Cotis_IPG_Rappel", "2007", "--mode", "Reimpression", "--rang", "2", "1")
 
         Assert.Equal("03/05/2007", Champ("Doc_Lettre_Cotis_IPG_Rappel-1.txt", "DtEdition"))
         Assert.Equal("02/04/2007", Champ("Doc_Lettre_Cotis_IPG_Rappel-1.txt", "DtEnvoiInit1"))

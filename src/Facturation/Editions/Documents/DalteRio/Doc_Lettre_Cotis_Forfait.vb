@@ -123,7 +123,7 @@ Namespace Facturation.Editions.Documents.DalteRio
 
             ' A copy reprints the date of the original edition from the history, so it matches the
             ' first print; otherwise today's date is used.
-            If e.ModeEdition = ModeEditionDocument.Copy Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 doc.FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString())
             Else
                 doc.FormFieldSetValue("DtEdition", Date.Now.ToShortDateString())
@@ -193,7 +193,7 @@ Namespace Facturation.Editions.Documents.DalteRio
 
             ' The 2008 template is filled through bookmarks; only MontantCotVariable above goes
             ' through a form field.
-            If e.ModeEdition = ModeEditionDocument.Copy Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 doc.BookmarkSetTexte("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString())
             Else
                 doc.BookmarkSetTexte("DtEdition", Date.Now.ToShortDateString())
@@ -247,7 +247,7 @@ Namespace Facturation.Editions.Documents.DalteRio
             doc.FormFieldSetValue("Adresse", facture.AdresseSeuleFormatted.ToPrintString)
             doc.FormFieldSetValue("CPVille", facture.CodePostalCommune)
 
-            If e.ModeEdition = ModeEditionDocument.Copy Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 doc.FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString())
             Else
                 doc.FormFieldSetValue("DtEdition", Date.Now.ToShortDateString())
@@ -270,7 +270,7 @@ Namespace Facturation.Editions.Documents.DalteRio
             doc.FormFieldSetValue("Adresse", facture.AdresseSeuleFormatted.ToPrintString)
             doc.FormFieldSetValue("CPVille", facture.CodePostalCommune)
 
-            If e.ModeEdition = ModeEditionDocument.Copy Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 doc.FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString())
             Else
                 doc.FormFieldSetValue("DtEdition", Date.Now.ToShortDateString())

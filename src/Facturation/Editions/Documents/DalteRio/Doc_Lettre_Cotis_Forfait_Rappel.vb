@@ -114,7 +114,7 @@ Namespace Facturation.Editions.Documents.DalteRio
             ' When reprinting an existing history entry, its stored date and rank are reused, so
             ' the reprint matches the letter that was sent, including its deadline. Any other mode
             ' produces a new mailing dated now, with the next rank.
-            If e.ModeEdition = ModeEditionDocument.ImprimerVue Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 date_edition_courant = e.EditHistoView.DateHeureEdition
                 rang_courant = e.EditHistoView.Rang
             Else
@@ -218,7 +218,7 @@ Namespace Facturation.Editions.Documents.DalteRio
             Dim rang_courant As Byte
             Dim date_edition_courant As Date
 
-            If e.ModeEdition = ModeEditionDocument.ImprimerVue Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 date_edition_courant = e.EditHistoView.DateHeureEdition
                 rang_courant = e.EditHistoView.Rang
             Else
@@ -321,7 +321,7 @@ Namespace Facturation.Editions.Documents.DalteRio
             Dim rang_courant As Byte
             Dim date_edition_courant As Date
 
-            If e.ModeEdition = ModeEditionDocument.ImprimerVue Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 date_edition_courant = e.EditHistoView.DateHeureEdition
                 rang_courant = e.EditHistoView.Rang
             Else
@@ -392,7 +392,7 @@ Namespace Facturation.Editions.Documents.DalteRio
             Dim rang_courant As Byte
             Dim date_edition_courant As Date
 
-            If e.ModeEdition = ModeEditionDocument.ImprimerVue Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 date_edition_courant = e.EditHistoView.DateHeureEdition
                 rang_courant = e.EditHistoView.Rang
             Else

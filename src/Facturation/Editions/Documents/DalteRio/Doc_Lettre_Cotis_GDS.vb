@@ -137,7 +137,7 @@ Namespace Facturation.Editions.Documents.DalteRio
 
                 ' A reprint from history shows the original edition date, so the copy matches the
                 ' letter first sent.
-                If (e.ModeEdition = ModeEditionDocument.EditHisto) Then
+                If (e.ModeEdition = ModeEditionDocument.Reimpression) Then
                     .FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString)
                 Else
                     .FormFieldSetValue("DtEdition", Date.Now.ToShortDateString)
@@ -209,7 +209,7 @@ Namespace Facturation.Editions.Documents.DalteRio
 
                 ' The 2008 template uses bookmarks, while 2007, 2009 and 2010 use form fields. The
                 ' names must match the template of each year.
-                If (e.ModeEdition = ModeEditionDocument.EditHisto) Then
+                If (e.ModeEdition = ModeEditionDocument.Reimpression) Then
                     .BookmarkSetTexte("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString)
                 Else
                     .BookmarkSetTexte("DtEdition", Date.Now.ToShortDateString)
@@ -283,7 +283,7 @@ Namespace Facturation.Editions.Documents.DalteRio
                     .FormFieldSetValue("Adresse", facture.AdresseSeuleFormatted.ToPrintString)
                     .FormFieldSetValue("CPVille", facture.CodePostalCommune)
 
-                    If (e.ModeEdition = ModeEditionDocument.EditHisto) Then
+                    If (e.ModeEdition = ModeEditionDocument.Reimpression) Then
                         .FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString)
                     Else
                         .FormFieldSetValue("DtEdition", Date.Now.ToShortDateString)
@@ -309,7 +309,7 @@ Namespace Facturation.Editions.Documents.DalteRio
                 .FormFieldSetValue("Adresse", facture.AdresseSeuleFormatted.ToPrintString)
                 .FormFieldSetValue("CPVille", facture.CodePostalCommune)
 
-                If (e.ModeEdition = ModeEditionDocument.EditHisto) Then
+                If (e.ModeEdition = ModeEditionDocument.Reimpression) Then
                     .FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString)
                 Else
                     .FormFieldSetValue("DtEdition", Date.Now.ToShortDateString)

@@ -55,12 +55,12 @@ Namespace Facturation.Editions.Documents.DalteRio
             Dim subDir As String = IO.Path.Combine(ModeleDirectory.FullName, "Cotisation")
 
             ' Years outside 2007 to 2014 leave e.ModeleFileName as it was after the base call. So
-            ' does 2007 with a model number other than Modele1 or Modele2. Each year's folder and
+            ' does 2007 with a model number other than N1 or N2. Each year's folder and
             ' file name must exist under the Cotisation template directory.
             If Me._Annee = 2007 Then
-                If Me._NumModele = NumeroModeleDocument.Modele1 Then
+                If Me._NumModele = NumeroModeleDocument.N1 Then
                     e.ModeleFileName = IO.Path.Combine(subDir, "2007", "COTIS_GDS_Courrier 2007 Rappel.doc")
-                ElseIf Me._NumModele = NumeroModeleDocument.Modele2 Then
+                ElseIf Me._NumModele = NumeroModeleDocument.N2 Then
                     e.ModeleFileName = IO.Path.Combine(subDir, "2007", "COTIS_GDS_Courrier 2007 Rappel 2 et plus.doc")
                 End If
             ElseIf Me._Annee = 2008 Then
@@ -166,10 +166,10 @@ Namespace Facturation.Editions.Documents.DalteRio
                 Dim flgWrite As Boolean = False
 
                 ' 2007 is the only year with two templates, and each instance writes only the
-                ' ranks that belong to its model. Rank 1 goes with Modele1 and rank 2 and above
-                ' with Modele2. Any other pairing, including rank 0, cancels the document.
-                If rang = 1 And _NumModele = NumeroModeleDocument.Modele1 Then : flgWrite = True
-                ElseIf rang > 1 And _NumModele = NumeroModeleDocument.Modele2 Then : flgWrite = True
+                ' ranks that belong to its model. Rank 1 goes with N1 and rank 2 and above
+                ' with N2. Any other pairing, including rank 0, cancels the document.
+                If rang = 1 And _NumModele = NumeroModeleDocument.N1 Then : flgWrite = True
+                ElseIf rang > 1 And _NumModele = NumeroModeleDocument.N2 Then : flgWrite = True
                 End If
 
                 If flgWrite = False Then

@@ -56,7 +56,7 @@ Friend NotInheritable Class Doc_Lettre_Cotis_IPG
 
         ' A history reprint is cancelled and marked handled before any field is filled, so none of
         ' the WriteXXXX methods runs in that mode. The base handler runs first.
-        If e.ModeEdition = ModeEditionDocument.EditHistory Then
+        If e.ModeEdition = ModeEditionDocument.Reimpression Then
             e.Cancel = True
             e.Handled = True
             Return
@@ -91,7 +91,7 @@ Friend NotInheritable Class Doc_Lettre_Cotis_IPG
         Dim nbNaiss98 As Integer = If(cheptel Is Nothing OrElse cheptel.StockN98Disponible Is Nothing, 0, cheptel.StockN98Disponible.Count)
 
         With e.Document
-            If e.ModeEdition = ModeEditionDocument.EditHistory Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 .FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString())
             Else
                 .FormFieldSetValue("DtEdition", Date.Now.ToShortDateString())
@@ -184,7 +184,7 @@ Friend NotInheritable Class Doc_Lettre_Cotis_IPG
         Dim infoRemise As String = String.Empty
 
         With e.Document
-            If e.ModeEdition = ModeEditionDocument.EditHistory Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 .FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString())
             Else
                 .FormFieldSetValue("DtEdition", Date.Now.ToShortDateString())
@@ -276,7 +276,7 @@ Friend NotInheritable Class Doc_Lettre_Cotis_IPG
         Dim infoRemise As String = String.Empty
 
         With e.Document
-            If e.ModeEdition = ModeEditionDocument.EditHistory Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 ' The 2008 template is filled through bookmarks, not form fields. Each name
                 ' written here must exist as a bookmark in the 2008 .doc.
                 .BookmarkSetTexte("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString())

@@ -106,7 +106,7 @@ Namespace Facturation.Editions.Documents.DalteRio
             ' A reissue reprints the date of the edition being reissued. The first-sending date is
             ' taken from the follow-up one rank below it. For example, reissuing rank 3 reads
             ' follow-up 2. A rank of 0 makes CByte(-1) throw an OverflowException.
-            If e.ModeEdition = ModeEditionDocument.Réédition Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 dtEdition = e.EditHistoView.DateHeureEdition
                 Dim RangSuiviCourant As Byte = e.EditHistoView.Rang
                 Dim suivi As IEditHistoSuivi = facture.EditionAppelCotisation.GetSuivi(CByte(RangSuiviCourant - 1))
@@ -193,7 +193,7 @@ Namespace Facturation.Editions.Documents.DalteRio
                 Throw New InvalidOperationException("Aucun historique d'édition n'a été trouvé pour la facture ID={0}.".ToFormatInvariant(facture.IdFacture))
             End If
 
-            If e.ModeEdition = ModeEditionDocument.Réédition Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 dtEdition = e.EditHistoView.DateHeureEdition
                 Dim RangSuiviCourant As Byte = e.EditHistoView.Rang
                 Dim suivi As IEditHistoSuivi = facture.EditionAppelCotisation.GetSuivi(CByte(RangSuiviCourant - 1))
@@ -280,7 +280,7 @@ Namespace Facturation.Editions.Documents.DalteRio
                 Throw New InvalidOperationException("Aucun historique d'édition n'a été trouvé pour la facture ID={0}.".ToFormatInvariant(facture.IdFacture))
             End If
 
-            If e.ModeEdition = ModeEditionDocument.Réédition Then
+            If e.ModeEdition = ModeEditionDocument.Reimpression Then
                 dtEdition = e.EditHistoView.DateHeureEdition
                 Dim RangSuiviCourant As Byte = e.EditHistoView.Rang
                 Dim suivi As IEditHistoSuivi = facture.EditionAppelCotisation.GetSuivi(CByte(RangSuiviCourant - 1))
