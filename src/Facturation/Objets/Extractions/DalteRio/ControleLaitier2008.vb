@@ -495,9 +495,9 @@ Namespace Facturation.Objets.Extractions.DalteRio
 			Dim dept As String = String.Empty
 			' Departments 67 and 68 become the patterns "67%" and "68%". Any other value becomes
 			' "%".
-			If (departement = CType(67, GallaTor.Objets.References.Departement)) Then
+			If (departement = GallaTor.Objets.References.Departement.BasRhin) Then
 				dept = "67%"
-			ElseIf (departement = CType(68, GallaTor.Objets.References.Departement)) Then
+			ElseIf (departement = GallaTor.Objets.References.Departement.HautRhin) Then
 				dept = "68%"
 			Else
 				dept = "%"
