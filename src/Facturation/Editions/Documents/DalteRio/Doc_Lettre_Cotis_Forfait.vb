@@ -173,17 +173,17 @@ Namespace Facturation.Editions.Documents.DalteRio
             ' line under the FDSEA line.
             If (Not cotisation.AvecPartCaisseSolidarite) And cotisation.AvecPartFdsea Then
 
-                montantVariable = "- Cotisation F.D.S.E.A.               : " & vbTab & "0,50 �".ToFormatInvariant
+                montantVariable = "- Cotisation F.D.S.E.A.               : " & vbTab & "0,50 �"
 
             ElseIf (cotisation.AvecPartCaisseSolidarite) And (Not cotisation.AvecPartFdsea) Then
 
-                montantVariable = "- Caisse solidarit� sanitaire        : " & vbTab & "1,35 � (voir document joint)".ToFormatInvariant
+                montantVariable = "- Caisse solidarit� sanitaire        : " & vbTab & "1,35 � (voir document joint)"
 
             ElseIf (cotisation.AvecPartCaisseSolidarite) And (cotisation.AvecPartFdsea) Then
 
-                montantVariable = "- Cotisation F.D.S.E.A.               : " & vbTab & "0,50 �".ToFormatInvariant
+                montantVariable = "- Cotisation F.D.S.E.A.               : " & vbTab & "0,50 �"
                 montantVariable &= Environment.NewLine
-                montantVariable &= "- Caisse solidarit� sanitaire        : " & vbTab & "1,35 � (voir document joint)".ToFormatInvariant
+                montantVariable &= "- Caisse solidarit� sanitaire        : " & vbTab & "1,35 � (voir document joint)"
 
             End If
 

@@ -192,15 +192,15 @@ Namespace Facturation.Editions.Documents.DalteRio
             With e.Document
                 If Not (cotis.AvecPartCaisseSolidarite) And cotis.AvecPartFdsea Then
                     montantUnitTxt += 0.15D
-                    montantCotVariableTxt = "- Cotisation F.D.S.E.A." & vbTab & ":" & vbTab & "0,15 €".ToFormatInvariant
+                    montantCotVariableTxt = "- Cotisation F.D.S.E.A." & vbTab & ":" & vbTab & "0,15 €"
                 ElseIf cotis.AvecPartCaisseSolidarite And Not (cotis.AvecPartFdsea) Then
                     montantUnitTxt += 0.5D
-                    montantCotVariableTxt = "- Caisse solidarité sanitaire" & vbTab & ":" & vbTab & "0,50 €".ToFormatInvariant
+                    montantCotVariableTxt = "- Caisse solidarité sanitaire" & vbTab & ":" & vbTab & "0,50 €"
                 ElseIf cotis.AvecPartCaisseSolidarite And cotis.AvecPartFdsea Then
                     montantUnitTxt += 0.15D + 0.5D
-                    montantCotVariableTxt = "- Cotisation F.D.S.E.A." & vbTab & ":" & vbTab & "0,15 €".ToFormatInvariant
+                    montantCotVariableTxt = "- Cotisation F.D.S.E.A." & vbTab & ":" & vbTab & "0,15 €"
                     montantCotVariableTxt &= Environment.NewLine
-                    montantCotVariableTxt &= "- Caisse solidarité sanitaire" & vbTab & ":" & vbTab & "0,50 €".ToFormatInvariant
+                    montantCotVariableTxt &= "- Caisse solidarité sanitaire" & vbTab & ":" & vbTab & "0,50 €"
                 End If
 
                 ' The appended space means the field is never set to an empty string, even when

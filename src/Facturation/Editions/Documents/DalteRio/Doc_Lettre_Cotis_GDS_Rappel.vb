@@ -277,17 +277,17 @@ Namespace Facturation.Editions.Documents.DalteRio
                 ' neither applies, no branch runs.
                 If Not .AvecPartCaisseSolidarite And .AvecPartFdsea Then
                     tarif += 0.15D
-                    constituantMontantCotVariable = "- Cotisation F.D.S.E.A." & vbTab & ":" & vbTab & "0,15 €".ToFormatInvariant()
+                    constituantMontantCotVariable = "- Cotisation F.D.S.E.A." & vbTab & ":" & vbTab & "0,15 €"
                 ElseIf .AvecPartCaisseSolidarite And Not .AvecPartFdsea Then
                     tarif += 0.5D
-                    constituantMontantCotVariable = "- Caisse solidarité sanitaire" & vbTab & ":" & vbTab & "0,50 €".ToFormatInvariant
+                    constituantMontantCotVariable = "- Caisse solidarité sanitaire" & vbTab & ":" & vbTab & "0,50 €"
                 ' 0.65 is the sum of the FDSEA part (0.15) and the solidarity part (0.50). Both
                 ' lines are written, separated by a newline.
                 ElseIf .AvecPartCaisseSolidarite And .AvecPartFdsea Then
                     tarif += 0.65D
-                    constituantMontantCotVariable = "- Cotisation F.D.S.E.A." & vbTab & ":" & vbTab & "0,15 €".ToFormatInvariant
+                    constituantMontantCotVariable = "- Cotisation F.D.S.E.A." & vbTab & ":" & vbTab & "0,15 €"
                     constituantMontantCotVariable &= Environment.NewLine
-                    constituantMontantCotVariable &= "- Caisse solidarité sanitaire" & vbTab & ":" & vbTab & "0,50 €".ToFormatInvariant
+                    constituantMontantCotVariable &= "- Caisse solidarité sanitaire" & vbTab & ":" & vbTab & "0,50 €"
                 End If
 
                 'Récupération des informations dépendantes du mode d'édition :
